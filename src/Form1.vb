@@ -10,10 +10,10 @@ Public Class Form1
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim ipset As StreamReader = New StreamReader("Reader.ini")
-        Me.readerip = ipset.ReadLine()
-        Me.TxPower = Convert.ToInt32(ipset.ReadLine())
-        ipset.Close()
+        Using ipset As StreamReader = New StreamReader("Reader.ini")
+            Me.readerip = ipset.ReadLine()
+            Me.TxPower = Convert.ToInt32(ipset.ReadLine())
+        End Using
         Me.Timer1.Enabled = True
         StartRead()
         If reader.IsConnected Then
@@ -59,8 +59,10 @@ Public Class Form1
             AddHandler reader.TagsReported, AddressOf OnTagsReported
             reader.Start()
         Catch ex As Exception
-            ' A red panel is what makes Timer1 retry the connection.
+            ' A red panel is what makes Timer1 retry the connection, so a link whose settings or
+            ' start failed is dropped to keep it red.
             Me.Panel1.BackColor = Color.Red
+            If reader.IsConnected Then reader.Disconnect()
         End Try
     End Sub
     Private Sub OnTagsReported(ByVal sender As ImpinjReader, ByVal report As TagReport)
@@ -114,8 +116,11 @@ Public Class Form1
         End If
 
         If IsIssued(msg) = False Then
-            ' The GPO stays on until Timer2 fires 2000 ms later.
-            reader.SetGpo(1, True)
+            ' The GPO stays on until Timer2 fires 2000 ms later. A dropped link still lists the read.
+            Try
+                reader.SetGpo(1, True)
+            Catch ex As Exception
+            End Try
 
             Me.Timer2.Enabled = True
             grid.Rows.Insert(0)
@@ -134,7 +139,12 @@ Public Class Form1
         reader.Disconnect()
     End Sub
     Private Sub ConnectionLost(ByVal reader As ImpinjReader)
-        Me.Panel1.BackColor = Color.Red
+        ' The reader raises this on its own thread, so the panel is changed on the form's thread.
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New Action(Of ImpinjReader)(AddressOf ConnectionLost), reader)
+        Else
+            Me.Panel1.BackColor = Color.Red
+        End If
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick

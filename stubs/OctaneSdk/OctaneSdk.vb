@@ -114,13 +114,13 @@ Public Class ImpinjReader
         writer = New StreamWriter(link.GetStream()) With {.AutoFlush = True, .NewLine = vbLf}
         reporting = False
         client = link
-        Dim listen As New Thread(Sub() ReadReports(link)) With {.IsBackground = True}
+        Dim lines As New StreamReader(link.GetStream())
+        Dim listen As New Thread(Sub() ReadReports(link, lines)) With {.IsBackground = True}
         listen.Start()
     End Sub
 
-    Private Sub ReadReports(ByVal link As TcpClient)
+    Private Sub ReadReports(ByVal link As TcpClient, ByVal lines As StreamReader)
         Try
-            Dim lines As New StreamReader(link.GetStream())
             Dim line As String = lines.ReadLine()
             While line IsNot Nothing
                 If reporting Then RaiseEvent TagsReported(Me, New TagReport(line))
@@ -147,6 +147,8 @@ Public Class ImpinjReader
     Public Sub ApplySettings(ByVal settings As Settings)
         Dim line As String = String.Format("settings mode {0} search {1} session {2}", settings.ReaderMode, settings.SearchMode, settings.Session)
         For Each antenna As AntennaConfig In settings.Antennas.Items
+            ' Like the device, refuse a transmit power outside 10 to 32.5 dBm.
+            If antenna.IsEnabled AndAlso (antenna.TxPowerInDbm < 10 OrElse antenna.TxPowerInDbm > 32.5) Then Throw New ArgumentOutOfRangeException("TxPowerInDbm")
             If antenna.IsEnabled Then line &= String.Format(" antenna {0} {1} dBm", antenna.PortNumber, antenna.TxPowerInDbm)
         Next
         Send(line)

@@ -95,10 +95,23 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub RefusedSettingsShowRedUntilTimer1Retries()
+        File.WriteAllLines("Reader.ini", {"127.0.0.1", "40"})
+        listener.Start()
+        form.Show()
+        Assert.Equal(Color.Red, form.Panel1.BackColor)
+        Accept()
+        Accept()
+    End Sub
+
+    <Fact>
     Public Sub LostLinkShowsRedThenReconnects()
         StartConnected()
+        Dim offUiThread As Boolean = False
+        AddHandler form.Panel1.BackColorChanged, Sub() offUiThread = offUiThread OrElse form.InvokeRequired
         link.Close()
         WaitFor(Function() form.Panel1.BackColor = Color.Red)
+        Assert.False(offUiThread, "the panel was changed off the form's thread")
         Accept()
         WaitFor(Function() form.Panel1.BackColor = Color.Green)
     End Sub
