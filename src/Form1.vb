@@ -62,7 +62,7 @@ Public Class Form1
             ' A red panel is what makes Timer1 retry the connection, so a link whose settings or
             ' start failed is dropped to keep it red.
             Me.Panel1.BackColor = Color.Red
-            If reader.IsConnected Then reader.Disconnect()
+            reader.Disconnect()
         End Try
     End Sub
     Private Sub OnTagsReported(ByVal sender As ImpinjReader, ByVal report As TagReport)

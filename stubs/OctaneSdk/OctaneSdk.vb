@@ -147,9 +147,11 @@ Public Class ImpinjReader
     Public Sub ApplySettings(ByVal settings As Settings)
         Dim line As String = String.Format("settings mode {0} search {1} session {2}", settings.ReaderMode, settings.SearchMode, settings.Session)
         For Each antenna As AntennaConfig In settings.Antennas.Items
-            ' Like the device, refuse a transmit power outside 10 to 32.5 dBm.
-            If antenna.IsEnabled AndAlso (antenna.TxPowerInDbm < 10 OrElse antenna.TxPowerInDbm > 32.5) Then Throw New ArgumentOutOfRangeException("TxPowerInDbm")
-            If antenna.IsEnabled Then line &= String.Format(" antenna {0} {1} dBm", antenna.PortNumber, antenna.TxPowerInDbm)
+            If antenna.IsEnabled Then
+                ' Like the device, refuse a transmit power outside 10 to 32.5 dBm.
+                If antenna.TxPowerInDbm < 10 OrElse antenna.TxPowerInDbm > 32.5 Then Throw New ArgumentOutOfRangeException("TxPowerInDbm")
+                line &= String.Format(" antenna {0} {1} dBm", antenna.PortNumber, antenna.TxPowerInDbm)
+            End If
         Next
         Send(line)
     End Sub
