@@ -1,7 +1,7 @@
 Imports Impinj.OctaneSdk
 Imports System.IO
 Public Class Form1
-    Public Delegate Sub UpdateRichEditCallback(ByVal [text] As String)
+    Public Delegate Sub UpdateGridCallback(ByVal [text] As String)
     Private reader As New ImpinjReader()
     Public readerip As String
     Public TxPower As Integer
@@ -72,11 +72,11 @@ Public Class Form1
         ' and show the data.  
         For Each tag As Tag In report
             Dim id As String = tag.Epc.ToHexString()
-            AppendToRichEditControl(id)
+            AppendToGrid(id)
 
         Next
     End Sub
-    Private Sub AppendToRichEditControl(ByVal msg As String)
+    Private Sub AppendToGrid(ByVal msg As String)
         ' If this call came from a thread other than the one used to
         ' create the control, the InvokeRequired property will return
         ' true. In this case, BeginInvoke() a delegate to make the call
@@ -86,12 +86,12 @@ Public Class Form1
             Dim args As Object() = New Object() {msg}
             ' Tag reports arrive off the UI thread, so the grid update is queued to the thread
             ' that owns the grid.
-            grid.BeginInvoke(New UpdateRichEditCallback(AddressOf OnUpdateRichEdit), args)
+            grid.BeginInvoke(New UpdateGridCallback(AddressOf OnUpdateGrid), args)
         Else
-            OnUpdateRichEdit(msg)
+            OnUpdateGrid(msg)
         End If
     End Sub
-    Private Sub OnUpdateRichEdit(ByVal msg As String)
+    Private Sub OnUpdateGrid(ByVal msg As String)
         msg = ToChar(msg)
         Dim IsExist As Boolean = False
         Dim matchIndex As Integer
