@@ -83,10 +83,9 @@ Public Class Form1
         ' on the control's thread.
 
         If Me.InvokeRequired Then
-            Dim args As Object() = New Object() {msg}
             ' Tag reports arrive off the UI thread, so the grid update is queued to the thread
             ' that owns the grid.
-            grid.BeginInvoke(New UpdateGridCallback(AddressOf OnUpdateGrid), args)
+            grid.BeginInvoke(New UpdateGridCallback(AddressOf OnUpdateGrid), msg)
         Else
             OnUpdateGrid(msg)
         End If
