@@ -93,7 +93,6 @@ Public Class Form1
     Private Sub OnUpdateGrid(ByVal msg As String)
         msg = ToChar(msg)
         Dim IsExist As Boolean = False
-        Dim matchIndex As Integer
         If grid.Rows.Count > 1 Then
             ' The grid's last row is the empty new-row line, so only rows 0 to Count - 2 hold
             ' reads.
@@ -106,7 +105,6 @@ Public Class Form1
                     If diff < 5 Then
                         IsExist = True
                     End If
-                    matchIndex = i
                 End If
             Next
         End If
