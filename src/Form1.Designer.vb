@@ -28,8 +28,8 @@ Partial Class Form1
         Me.grid = New System.Windows.Forms.DataGridView()
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.Timer2 = New System.Windows.Forms.Timer(Me.components)
-        Me.EPC = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.Count = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.AccnNo = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.ReadTime = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.notifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.Button1 = New System.Windows.Forms.Button()
         CType(Me.grid, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -46,7 +46,7 @@ Partial Class Form1
         'grid
         '
         Me.grid.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.grid.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.EPC, Me.Count})
+        Me.grid.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.AccnNo, Me.ReadTime})
         Me.grid.Location = New System.Drawing.Point(24, 57)
         Me.grid.Name = "grid"
         Me.grid.Size = New System.Drawing.Size(480, 266)
@@ -60,17 +60,17 @@ Partial Class Form1
         '
         Me.Timer2.Interval = 2000
         '
-        'EPC
+        'AccnNo
         '
-        Me.EPC.HeaderText = "Accn No"
-        Me.EPC.Name = "EPC"
-        Me.EPC.Width = 200
+        Me.AccnNo.HeaderText = "Accn No"
+        Me.AccnNo.Name = "AccnNo"
+        Me.AccnNo.Width = 200
         '
-        'Count
+        'ReadTime
         '
-        Me.Count.HeaderText = "Time"
-        Me.Count.Name = "Count"
-        Me.Count.Width = 150
+        Me.ReadTime.HeaderText = "Time"
+        Me.ReadTime.Name = "ReadTime"
+        Me.ReadTime.Width = 150
         '
         'notifyIcon1
         '
@@ -108,8 +108,8 @@ Partial Class Form1
     Friend WithEvents grid As System.Windows.Forms.DataGridView
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     Friend WithEvents Timer2 As System.Windows.Forms.Timer
-    Friend WithEvents EPC As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents Count As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents AccnNo As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ReadTime As System.Windows.Forms.DataGridViewTextBoxColumn
     Private WithEvents notifyIcon1 As System.Windows.Forms.NotifyIcon
     Friend WithEvents Button1 As System.Windows.Forms.Button
 
